@@ -47,10 +47,10 @@ Module CspStat
     Public Printeridx As Short
 
     ''' <summary>
-    ''' portArray is the address of a pinned byte buffer passed as a 32-bit integer, and Size is its
+    ''' portArray is the address of a pinned byte buffer, passed whole as IntPtr, and Size is its
     ''' length in bytes. The return value is the number of ports.
     ''' </summary>
-    Declare Function GetPrinterPortNum Lib "CspStat64.dll" Alias "GetPrinterPortNum" (ByVal portArray As Integer, ByRef Size As Integer) As Integer
+    Declare Function GetPrinterPortNum Lib "CspStat64.dll" Alias "GetPrinterPortNum" (ByVal portArray As IntPtr, ByRef Size As Integer) As Integer
     '共通
     Public CvPort As Integer
 
@@ -76,14 +76,14 @@ Module CspStat
     Public Declare Function CvGetMediaColorOffset Lib "CspStat64.dll" (ByVal lPortNum As Integer) As Integer
     Public Declare Function CvGetMediaLotNo Lib "CspStat64.dll" (ByVal lPortNum As Integer, ByVal s As String) As Integer
     ''' <summary>
-    ''' Parameters such as lpBuff and lpCmd carry addresses as Integer values. The wrapper functions
+    ''' Parameters such as lpBuff and lpCmd carry addresses as IntPtr values. The wrapper functions
     ''' below pin the array for the duration of the call and pass its address.
     ''' </summary>
-    Public Declare Function CvSetColorDataVersion_ Lib "CspStat64.dll" Alias "CvSetColorDataVersion" (ByVal lPortNum As Integer, ByVal lpBuff As Integer, ByVal bLen As Integer) As Integer
+    Public Declare Function CvSetColorDataVersion_ Lib "CspStat64.dll" Alias "CvSetColorDataVersion" (ByVal lPortNum As Integer, ByVal lpBuff As IntPtr, ByVal bLen As Integer) As Integer
     ''' <summary>
     ''' CvSetColorDataWrite_ and SetColorDataWrite_ bind the same export, "SetColorDataWrite".
     ''' </summary>
-    Public Declare Function CvSetColorDataWrite_ Lib "CspStat64.dll" Alias "SetColorDataWrite" (ByVal lPortNum As Integer, ByVal lpBuff As Integer, ByVal bLen As Integer) As Integer
+    Public Declare Function CvSetColorDataWrite_ Lib "CspStat64.dll" Alias "SetColorDataWrite" (ByVal lPortNum As Integer, ByVal lpBuff As IntPtr, ByVal bLen As Integer) As Integer
     Public Declare Function CvGetColorDataVersion Lib "CspStat64.dll" (ByVal lPortNum As Integer, ByVal s As String) As Integer
     Public Declare Function CvSetColorDataClear Lib "CspStat64.dll" (ByVal lPortNum As Integer) As Integer
     Public Declare Function CvGetColorDataChecksum Lib "CspStat64.dll" (ByVal lPortNum As Integer, ByVal s As String) As Integer
@@ -97,10 +97,10 @@ Module CspStat
     ''' <summary>
     ''' CvSetFirmwDataWrite_ and SetFirmwDataWrite_ bind the same export, "SetFirmwDataWrite".
     ''' </summary>
-    Public Declare Function CvSetFirmwDataWrite_ Lib "CspStat64.dll" Alias "SetFirmwDataWrite" (ByVal lPortNum As Integer, ByVal lpBuff As Integer, ByVal bLen As Integer) As Integer
-    Public Declare Function CvSetCommand_ Lib "CspStat64.dll" Alias "CvSetCommand" (ByVal lPortNum As Integer, ByVal lpCmd As Integer, ByVal dwCmdLen As Integer) As Integer
-    Public Declare Function CvGetCommand_ Lib "CspStat64.dll" Alias "CvGetCommand" (ByVal lPortNum As Integer, ByVal lpCmd As Integer, ByVal dwCmdLen As Integer, ByVal lpRetBuff As String, ByVal dwRetBuffSize As Integer, ByRef lpdwRetLen As Integer) As Integer
-    Public Declare Function CvGetCommandEX_ Lib "CspStat64.dll" Alias "CvGetCommandEX" (ByVal lPortNum As Integer, ByVal lpCmd As Integer, ByVal dwCmdLen As Integer, ByVal lpRetBuff As String, ByVal dwRetBuffSize As Integer) As Integer
+    Public Declare Function CvSetFirmwDataWrite_ Lib "CspStat64.dll" Alias "SetFirmwDataWrite" (ByVal lPortNum As Integer, ByVal lpBuff As IntPtr, ByVal bLen As Integer) As Integer
+    Public Declare Function CvSetCommand_ Lib "CspStat64.dll" Alias "CvSetCommand" (ByVal lPortNum As Integer, ByVal lpCmd As IntPtr, ByVal dwCmdLen As Integer) As Integer
+    Public Declare Function CvGetCommand_ Lib "CspStat64.dll" Alias "CvGetCommand" (ByVal lPortNum As Integer, ByVal lpCmd As IntPtr, ByVal dwCmdLen As Integer, ByVal lpRetBuff As String, ByVal dwRetBuffSize As Integer, ByRef lpdwRetLen As Integer) As Integer
+    Public Declare Function CvGetCommandEX_ Lib "CspStat64.dll" Alias "CvGetCommandEX" (ByVal lPortNum As Integer, ByVal lpCmd As IntPtr, ByVal dwCmdLen As Integer, ByVal lpRetBuff As String, ByVal dwRetBuffSize As Integer) As Integer
 
 
     Public Declare Function GetFirmwVersion Lib "CspStat64.dll" (ByVal lPortNum As Integer, ByVal s As String) As Integer
@@ -119,8 +119,8 @@ Module CspStat
     Public Declare Function GetMediaColorOffset Lib "CspStat64.dll" (ByVal lPortNum As Integer) As Integer
     Public Declare Function GetMediaLotNo Lib "CspStat64.dll" (ByVal lPortNum As Integer, ByVal s As String) As Integer
     Public Declare Function GetMediaIdSetInfo Lib "CspStat64.dll" (ByVal lPortNum As Integer) As Integer
-    Public Declare Function SetColorDataVersion_ Lib "CspStat64.dll" Alias "SetColorDataVersion" (ByVal lPortNum As Integer, ByVal lpBuff As Integer, ByVal bLen As Integer) As Integer
-    Public Declare Function SetColorDataWrite_ Lib "CspStat64.dll" Alias "SetColorDataWrite" (ByVal lPortNum As Integer, ByVal lpBuff As Integer, ByVal bLen As Integer) As Integer
+    Public Declare Function SetColorDataVersion_ Lib "CspStat64.dll" Alias "SetColorDataVersion" (ByVal lPortNum As Integer, ByVal lpBuff As IntPtr, ByVal bLen As Integer) As Integer
+    Public Declare Function SetColorDataWrite_ Lib "CspStat64.dll" Alias "SetColorDataWrite" (ByVal lPortNum As Integer, ByVal lpBuff As IntPtr, ByVal bLen As Integer) As Integer
     Public Declare Function GetColorDataVersion Lib "CspStat64.dll" (ByVal lPortNum As Integer, ByVal s As String) As Integer
     Public Declare Function SetColorDataClear Lib "CspStat64.dll" (ByVal lPortNum As Integer) As Integer
     Public Declare Function GetColorDataChecksum Lib "CspStat64.dll" (ByVal lPortNum As Integer, ByVal s As String) As Integer
@@ -133,12 +133,12 @@ Module CspStat
     Public Declare Function SetClearCounterM Lib "CspStat64.dll" (ByVal lPortNum As Integer) As Integer
     Public Declare Function SetCounterP Lib "CspStat64.dll" (ByVal lPortNum As Integer, ByVal Counter As Integer) As Integer
     Public Declare Function SetFirmwUpdateMode Lib "CspStat64.dll" (ByVal lPortNum As Integer) As Integer
-    Public Declare Function SetFirmwDataWrite_ Lib "CspStat64.dll" Alias "SetFirmwDataWrite" (ByVal lPortNum As Integer, ByVal lpBuff As Integer, ByVal bLen As Integer) As Integer
+    Public Declare Function SetFirmwDataWrite_ Lib "CspStat64.dll" Alias "SetFirmwDataWrite" (ByVal lPortNum As Integer, ByVal lpBuff As IntPtr, ByVal bLen As Integer) As Integer
     Public Declare Function SetCutterMode Lib "CspStat64.dll" (ByVal lPortNum As Integer, ByVal d As Integer) As Integer
     Public Declare Function SetRetentionMode Lib "CspStat64.dll" (ByVal lPortNum As Integer, ByVal d As Integer) As Integer
     Public Declare Function SetPrinterFilter Lib "CspStat64.dll" (ByVal lFilter As Integer) As Integer
-    Public Declare Function SetCommand_ Lib "CspStat64.dll" Alias "SetCommand" (ByVal lPortNum As Integer, ByVal lpCmd As Integer, ByVal dwCmdLen As Integer) As Integer
-    Public Declare Function GetCommandEX_ Lib "CspStat64.dll" Alias "GetCommandEX" (ByVal lPortNum As Integer, ByVal lpCmd As Integer, ByVal dwCmdLen As Integer, ByVal lpRetBuff As String, ByVal dwRetBuffSize As Integer) As Integer
+    Public Declare Function SetCommand_ Lib "CspStat64.dll" Alias "SetCommand" (ByVal lPortNum As Integer, ByVal lpCmd As IntPtr, ByVal dwCmdLen As Integer) As Integer
+    Public Declare Function GetCommandEX_ Lib "CspStat64.dll" Alias "GetCommandEX" (ByVal lPortNum As Integer, ByVal lpCmd As IntPtr, ByVal dwCmdLen As Integer, ByVal lpRetBuff As String, ByVal dwRetBuffSize As Integer) As Integer
     Public Declare Function SetUSBTimeout Lib "CspStat64.dll" (ByVal lPortNum As Integer, ByVal lTime As Integer) As Integer
     Public Declare Function SetMediaSize Lib "CspStat64.dll" (ByVal lPortNum As Integer, ByVal lMedia As Integer) As Integer
     Public Declare Function SendImageData Lib "CspStat64.dll" (ByVal lPortNum As Integer, ByVal lpBuff As Integer, ByVal lXpos As Integer, ByVal lYpos As Integer, ByVal lWidth As Integer, ByVal lHeight As Integer) As Integer
@@ -174,7 +174,7 @@ Module CspStat
 
     Public Declare Function GetDunitUpdateStatus Lib "CspStat64.dll" (ByVal lPortNum As Integer, ByVal s As String) As Integer
     Public Declare Function SetDunitFirmwUpdateMode Lib "CspStat64.dll" (ByVal lPortNum As Integer, ByVal bBaudRate As Integer) As Integer
-    Public Declare Function SetDunitFirmwDataWrite_ Lib "CspStat64.dll" Alias "SetDunitFirmwDataWrite" (ByVal lPortNum As Integer, ByVal lpBuff As Integer, ByVal bLen As Integer) As Integer
+    Public Declare Function SetDunitFirmwDataWrite_ Lib "CspStat64.dll" Alias "SetDunitFirmwDataWrite" (ByVal lPortNum As Integer, ByVal lpBuff As IntPtr, ByVal bLen As Integer) As Integer
     '20140214 RetunMODE Add
     Public Declare Function SetRewindMode Lib "CspStat64.dll" (ByVal lPortNum As Integer, ByVal lMode As Integer) As Boolean
     Public Declare Function GetRewindMode Lib "CspStat64.dll" (ByVal lPortNum As Integer) As Integer
@@ -678,7 +678,7 @@ Module CspStat
         Dim dt() As Char = "0123456789012345678900".ToCharArray
         Dim arr() As Byte
         Dim hObj As Runtime.InteropServices.GCHandle
-        Dim pObj As Integer
+        Dim pObj As IntPtr
         Dim index As Integer
         Dim x As Integer
 
@@ -689,10 +689,10 @@ Module CspStat
         ' This produces a 20-byte buffer, room for ten two-byte entries. ASCII digits take one
         ' byte each in code page 65001 (UTF-8), so 20 characters give 20 bytes.
         arr = System.Text.Encoding.GetEncoding(65001).GetBytes(dt, 0, 20)
-        ' The array is pinned because its address is handed to the library as a plain integer. The
+        ' The array is pinned because its address is handed to the library as an IntPtr. The
         ' garbage collector must not move it while GetPrinterPortNum writes into it.
         hObj = Runtime.InteropServices.GCHandle.Alloc(arr, Runtime.InteropServices.GCHandleType.Pinned)        'パラメータ　引き渡し用バッファー
-        pObj = hObj.AddrOfPinnedObject.ToInt32                                                                  'バッファーポインター取得
+        pObj = hObj.AddrOfPinnedObject                                                                  'バッファーポインター取得
 
         ' The return value is the number of ports found across all models. Zero or less skips the
         ' loop and the filter call.
@@ -738,7 +738,7 @@ Module CspStat
     Public Function CvSetCommand(ByVal lPortNum As Integer, ByVal Cmd As String, ByVal dwCmdLen As Integer) As Integer
 
         Dim bufComand() As Byte
-        Dim pCommand As Integer
+        Dim pCommand As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
         Dim idx As Integer
         Dim x As Integer
@@ -751,7 +751,7 @@ Module CspStat
         bufComand = System.Text.Encoding.GetEncoding(65001).GetBytes(Cmd)                       'UTF8で文字列をByte配列に変換
         ' The pinned address stays valid only until Free is called below.
         arrayObj = Runtime.InteropServices.GCHandle.Alloc(bufComand, Runtime.InteropServices.GCHandleType.Pinned)       'ByTe配列をポインター化する
-        pCommand = arrayObj.AddrOfPinnedObject.ToInt32                                          'BYte配列へのポインター
+        pCommand = arrayObj.AddrOfPinnedObject                                          'BYte配列へのポインター
         CvSetCommand = CvSetCommand_(lPortNum, pCommand, dwCmdLen)
         arrayObj.Free()
 
@@ -763,11 +763,11 @@ Module CspStat
     ''' </summary>
     Function CvSetData(ByVal lPortNum As Integer, ByVal ByteArray() As Byte, ByVal dwLen As Integer) As Integer
 
-        Dim pCommand As Integer
+        Dim pCommand As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
 
         arrayObj = Runtime.InteropServices.GCHandle.Alloc(ByteArray, Runtime.InteropServices.GCHandleType.Pinned)       'ByTe配列をポインター化する
-        pCommand = arrayObj.AddrOfPinnedObject.ToInt32                                          'BYte配列へのポインター
+        pCommand = arrayObj.AddrOfPinnedObject                                          'BYte配列へのポインター
         CvSetData = CvSetCommand_(lPortNum, pCommand, dwLen)
         arrayObj.Free()
 
@@ -776,18 +776,16 @@ Module CspStat
     Function CvGetCommand(ByVal lPortNum As Integer, ByVal Cmd As String, ByVal dwCmdLen As Integer, ByRef rb As String, ByVal dwRetBuffSize As Integer, ByRef dwRetLen As Integer) As Integer
 
         Dim bufComand() As Byte
-        Dim pCommand As Integer
+        Dim pCommand As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
         Dim re As Integer
-        Dim pRet As Integer
         Dim ret As Integer
         Dim LenObj As Runtime.InteropServices.GCHandle
         bufComand = System.Text.Encoding.GetEncoding(65001).GetBytes(Cmd)                       'UTF8で文字列をByte配列に変換
         arrayObj = Runtime.InteropServices.GCHandle.Alloc(bufComand, Runtime.InteropServices.GCHandleType.Pinned)       'ByTe配列をポインター化する
         LenObj = Runtime.InteropServices.GCHandle.Alloc(dwRetLen, Runtime.InteropServices.GCHandleType.Pinned)       'ByTe配列をポインター化する
-        pCommand = arrayObj.AddrOfPinnedObject.ToInt32                                          'BYte配列へのポインター
-        pRet = arrayObj.AddrOfPinnedObject.ToInt32
-        ret = CvGetCommand_(lPortNum, pCommand, dwCmdLen, rb, dwRetBuffSize, pRet)
+        pCommand = arrayObj.AddrOfPinnedObject                                          'BYte配列へのポインター
+        ret = CvGetCommand_(lPortNum, pCommand, dwCmdLen, rb, dwRetBuffSize, dwRetLen)
 
         arrayObj.Free()
         LenObj.Free()
@@ -803,14 +801,14 @@ Module CspStat
     Function CvGetCommandEX(ByVal lPortNum As Integer, ByVal Cmd As String, ByVal dwCmdLen As Integer, ByRef rb As String, ByVal dwRetBuffSize As Integer) As Integer
 
         Dim bufComand() As Byte
-        Dim pCommand As Integer
+        Dim pCommand As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
         Dim re As Integer
 
         ' The command is UTF-8 encoded, and dwCmdLen is passed as given, as in CvSetCommand.
         bufComand = System.Text.Encoding.GetEncoding(65001).GetBytes(Cmd)                       'UTF8で文字列をByte配列に変換
         arrayObj = Runtime.InteropServices.GCHandle.Alloc(bufComand, Runtime.InteropServices.GCHandleType.Pinned)       'ByTe配列をポインター化する
-        pCommand = arrayObj.AddrOfPinnedObject.ToInt32                                          'BYte配列へのポインター
+        pCommand = arrayObj.AddrOfPinnedObject                                          'BYte配列へのポインター
 
         re = CvGetCommandEX_(lPortNum, pCommand, dwCmdLen, rb, dwRetBuffSize)
 
@@ -825,13 +823,13 @@ Module CspStat
     Public Function SetCommand(ByVal lPortNum As Integer, ByVal Cmd As String, ByVal dwCmdLen As Integer) As Integer
 
         Dim bufComand() As Byte
-        Dim pCommand As Integer
+        Dim pCommand As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
 
         ' The same steps as CvSetCommand, but through the SetCommand export.
         bufComand = System.Text.Encoding.GetEncoding(65001).GetBytes(Cmd)                       'UTF8で文字列をByte配列に変換
         arrayObj = Runtime.InteropServices.GCHandle.Alloc(bufComand, Runtime.InteropServices.GCHandleType.Pinned)       'ByTe配列をポインター化する
-        pCommand = arrayObj.AddrOfPinnedObject.ToInt32                                          'BYte配列へのポインター
+        pCommand = arrayObj.AddrOfPinnedObject                                          'BYte配列へのポインター
         SetCommand = SetCommand_(lPortNum, pCommand, dwCmdLen)
         arrayObj.Free()
 
@@ -843,13 +841,13 @@ Module CspStat
     Public Function GetCommandEX(ByVal lPortNum As Integer, ByVal Cmd As String, ByVal dwCmdLen As Integer, ByRef rb As String, ByVal dwRetBuffSize As Integer) As Integer
 
         Dim bufComand() As Byte
-        Dim pCommand As Integer
+        Dim pCommand As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
         Dim re As Integer
 
         bufComand = System.Text.Encoding.GetEncoding(65001).GetBytes(Cmd)                       'UTF8で文字列をByte配列に変換
         arrayObj = Runtime.InteropServices.GCHandle.Alloc(bufComand, Runtime.InteropServices.GCHandleType.Pinned)       'ByTe配列をポインター化する
-        pCommand = arrayObj.AddrOfPinnedObject.ToInt32                                          'BYte配列へのポインター
+        pCommand = arrayObj.AddrOfPinnedObject                                          'BYte配列へのポインター
 
         re = GetCommandEX_(lPortNum, pCommand, dwCmdLen, rb, dwRetBuffSize)
 
@@ -869,11 +867,11 @@ Module CspStat
         Dim idx As Integer
         Dim ib As Byte
         Dim ret As Integer
-        Dim pBuff As Integer
+        Dim pBuff As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
 
         arrayObj = Runtime.InteropServices.GCHandle.Alloc(ByteArray, Runtime.InteropServices.GCHandleType.Pinned)       'ByTe配列をポインター化する
-        pBuff = arrayObj.AddrOfPinnedObject.ToInt32                                             'BYte配列へのポインター
+        pBuff = arrayObj.AddrOfPinnedObject                                             'BYte配列へのポインター
         ret = SetFirmwDataWrite_(lPortNum, pBuff, dwLen)
         arrayObj.Free()
 
@@ -890,11 +888,11 @@ Module CspStat
         Dim idx As Integer
         Dim ib As Byte
         Dim ret As Integer
-        Dim pBuff As Integer
+        Dim pBuff As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
 
         arrayObj = Runtime.InteropServices.GCHandle.Alloc(ByteArray, Runtime.InteropServices.GCHandleType.Pinned)       'ByTe配列をポインター化する
-        pBuff = arrayObj.AddrOfPinnedObject.ToInt32                                             'BYte配列へのポインター
+        pBuff = arrayObj.AddrOfPinnedObject                                             'BYte配列へのポインター
         ret = SetDunitFirmwDataWrite_(lPortNum, pBuff, dwLen)
         arrayObj.Free()
 
@@ -908,13 +906,11 @@ Module CspStat
         Dim idx As Integer
         Dim ib As Byte
         Dim ret As Integer
-        Dim pBuff As Integer
+        Dim pBuff As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
 
-        ret = SetFirmwDataWrite(lPortNum, ByteArray, dwLen)
-
         arrayObj = Runtime.InteropServices.GCHandle.Alloc(ByteArray, Runtime.InteropServices.GCHandleType.Pinned)       'ByTe配列をポインター化する
-        pBuff = arrayObj.AddrOfPinnedObject.ToInt32                                             'BYte配列へのポインター
+        pBuff = arrayObj.AddrOfPinnedObject                                             'BYte配列へのポインター
         ret = CvSetFirmwDataWrite_(lPortNum, pBuff, dwLen)
         arrayObj.Free()
 
@@ -929,12 +925,12 @@ Module CspStat
 
         Dim ret As Integer
         Dim bufComand() As Byte
-        Dim pCommand As Integer
+        Dim pCommand As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
 
         bufComand = System.Text.Encoding.GetEncoding(65001).GetBytes(Cmd)                       'UTF8で文字列をByte配列に変換
         arrayObj = Runtime.InteropServices.GCHandle.Alloc(bufComand, Runtime.InteropServices.GCHandleType.Pinned)       'ByTe配列をポインター化する
-        pCommand = arrayObj.AddrOfPinnedObject.ToInt32                                          'BYte配列へのポインター
+        pCommand = arrayObj.AddrOfPinnedObject                                          'BYte配列へのポインター
         ret = CvSetColorDataVersion_(lPortNum, pCommand, dwCmdLen)
         arrayObj.Free()
 
@@ -949,12 +945,12 @@ Module CspStat
 
         Dim ret As Integer
         Dim bufComand() As Byte
-        Dim pCommand As Integer
+        Dim pCommand As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
 
         bufComand = System.Text.Encoding.GetEncoding(65001).GetBytes(Cmd)                       'UTF8で文字列をByte配列に変換
         arrayObj = Runtime.InteropServices.GCHandle.Alloc(bufComand, Runtime.InteropServices.GCHandleType.Pinned)       'ByTe配列をポインター化する
-        pCommand = arrayObj.AddrOfPinnedObject.ToInt32                                          'BYte配列へのポインター
+        pCommand = arrayObj.AddrOfPinnedObject                                          'BYte配列へのポインター
         ret = SetColorDataVersion_(lPortNum, pCommand, dwCmdLen)
         arrayObj.Free()
 
@@ -971,11 +967,11 @@ Module CspStat
         Dim idx As Integer
         Dim ib As Byte
         Dim ret As Integer
-        Dim pBuff As Integer
+        Dim pBuff As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
 
         arrayObj = Runtime.InteropServices.GCHandle.Alloc(ByteArray, Runtime.InteropServices.GCHandleType.Pinned)       'ByTe配列をポインター化する
-        pBuff = arrayObj.AddrOfPinnedObject.ToInt32                                             'BYte配列へのポインター
+        pBuff = arrayObj.AddrOfPinnedObject                                             'BYte配列へのポインター
         ret = CvSetColorDataWrite_(lPortNum, pBuff, dwLen)
         arrayObj.Free()
 
@@ -992,11 +988,11 @@ Module CspStat
         Dim idx As Integer
         Dim ib As Byte
         Dim ret As Integer
-        Dim pBuff As Integer
+        Dim pBuff As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
 
         arrayObj = Runtime.InteropServices.GCHandle.Alloc(ByteArray, Runtime.InteropServices.GCHandleType.Pinned)       'ByTe配列をポインター化する
-        pBuff = arrayObj.AddrOfPinnedObject.ToInt32                                             'BYte配列へのポインター
+        pBuff = arrayObj.AddrOfPinnedObject                                             'BYte配列へのポインター
         ret = SetColorDataWrite_(lPortNum, pBuff, dwLen)
         arrayObj.Free()
 
