@@ -40,7 +40,7 @@ static int attached(int port)
 {
     int model, number;
     char firmware[256];
-    return port >= 0 && read_port(port, &model, &number, firmware, sizeof firmware);
+    return read_port(port, &model, &number, firmware, sizeof firmware);
 }
 
 /* Takes the bytes for a printer: one line in CSPSTAT_LOG; returns their count. */
@@ -99,7 +99,7 @@ int GetFirmwVersion(int lPortNum, char *s)
     int model, number;
     char firmware[256];
 
-    if (lPortNum < 0 || !read_port(lPortNum, &model, &number, firmware, sizeof firmware))
+    if (!read_port(lPortNum, &model, &number, firmware, sizeof firmware))
         return 0;
     strcpy(s, firmware);
     return (int)strlen(firmware);
