@@ -778,17 +778,13 @@ Module CspStat
         Dim bufComand() As Byte
         Dim pCommand As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
-        Dim re As Integer
         Dim ret As Integer
-        Dim LenObj As Runtime.InteropServices.GCHandle
         bufComand = System.Text.Encoding.GetEncoding(65001).GetBytes(Cmd)                       'UTF8で文字列をByte配列に変換
         arrayObj = Runtime.InteropServices.GCHandle.Alloc(bufComand, Runtime.InteropServices.GCHandleType.Pinned)       'ByTe配列をポインター化する
-        LenObj = Runtime.InteropServices.GCHandle.Alloc(dwRetLen, Runtime.InteropServices.GCHandleType.Pinned)       'ByTe配列をポインター化する
         pCommand = arrayObj.AddrOfPinnedObject                                          'BYte配列へのポインター
         ret = CvGetCommand_(lPortNum, pCommand, dwCmdLen, rb, dwRetBuffSize, dwRetLen)
 
         arrayObj.Free()
-        LenObj.Free()
 
         Return ret
 
