@@ -589,13 +589,13 @@ Module CspStat
 
             Select Case PnumArray(n, 0)
                 ' Dispatches on the model code byte; the Case values match the *_DEF constants.
-                Case 1
+                Case CV_DEF
                     GetPrinterName = CV_NAME
-                Case 2
+                Case CW_DEF
                     ' 2013/03/04 modify Start
                     GetPrinterName = CW_NAME
                     ' 2013/03/04 modify End
-                Case 3
+                Case CX_DEF
                     ' Within code 3, the firmware prefix chooses the family name. Any prefix not
                     ' listed falls back to CX_NAME.
                     If pn = "DS40M" Then
@@ -609,7 +609,7 @@ Module CspStat
                     Else
                         GetPrinterName = CX_NAME
                     End If
-                Case 4
+                Case CXW_DEF
                     ' The same pattern as code 3: an unmatched prefix falls back to CXW_NAME.
                     If pn = "DS80M" Then
                         GetPrinterName = DS80M_NAME
@@ -622,7 +622,7 @@ Module CspStat
                     Else
                         GetPrinterName = CXW_NAME
                     End If
-                Case 5
+                Case CY_DEF
                     ' Both RX1 prefixes map to DSRX1_NAME, and both CY prefixes map to CY_NAME.
                     If pn = "DS-RX1CN" Then
                         GetPrinterName = DSRX1_NAME
@@ -635,27 +635,27 @@ Module CspStat
                     Else
                         GetPrinterName = CY_NAME
                     End If
-                Case 6
+                Case CW2_DEF
                     ' 2013/03/04 modify Start
                     GetPrinterName = CW2_NAME
                     ' 2013/03/04 modify End
-                Case 7
+                Case DSRX1TC_DEF
                     GetPrinterName = DPTC10_NAME
-                Case 8
+                Case DS80DUP_DEF
                     GetPrinterName = DS80DUP_NAME
-                Case 20
+                Case DS620_DEF
                     GetPrinterName = DS620_NAME
-                Case 21
+                Case DS620H_DEF
                     GetPrinterName = DS620H_NAME
-                Case 23
+                Case DS621_DEF
                     GetPrinterName = DS621_NAME
-                Case 30
+                Case DS820_DEF
                     GetPrinterName = DS820_NAME
-                Case 91
+                Case DIRS1_DEF
                     GetPrinterName = DIRS1_NAME
                 ' The tower controller returns without the two-digit number suffix, unlike every
                 ' other model.
-                Case 10
+                Case TOWR_DEF
                     GetPrinterName = TOWER_NAME '2013/04/15 add
                     Exit Function
                 ' An unknown code returns "" and skips the suffix, so no bare number is ever
