@@ -679,8 +679,6 @@ Module CspStat
         Dim arr() As Byte
         Dim hObj As Runtime.InteropServices.GCHandle
         Dim pObj As IntPtr
-        Dim index As Integer
-        Dim x As Integer
 
         ' The count is reset so each scan rebuilds PrinterList from slot 0. Slots past the new
         ' count keep whatever an earlier scan left there.
@@ -859,9 +857,6 @@ Module CspStat
     ''' </summary>
     Public Function SetFirmwDataWrite(ByVal lPortNum As Integer, ByVal ByteArray() As Byte, ByVal dwLen As Integer) As Integer
 
-        Dim lBuff As Integer                                                                    'いらない？いったんきになる
-        Dim idx As Integer
-        Dim ib As Byte
         Dim ret As Integer
         Dim pBuff As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
@@ -880,9 +875,6 @@ Module CspStat
     ''' </summary>
     Public Function SetDunitFirmwDataWrite(ByVal lPortNum As Integer, ByVal ByteArray() As Byte, ByVal dwLen As Integer) As Integer
 
-        Dim lBuff As Integer                                                                    'いらない？いったんきになる
-        Dim idx As Integer
-        Dim ib As Byte
         Dim ret As Integer
         Dim pBuff As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
@@ -898,9 +890,6 @@ Module CspStat
 
     Public Function CvSetFirmwDataWrite(ByVal lPortNum As Integer, ByVal ByteArray() As Byte, ByVal dwLen As Integer) As Integer
 
-        Dim lBuff As Integer                                                                    'いらない？いったんきになる
-        Dim idx As Integer
-        Dim ib As Byte
         Dim ret As Integer
         Dim pBuff As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
@@ -959,9 +948,6 @@ Module CspStat
     ''' </summary>
     Public Function CvSetColorDataWrite(ByVal lPortNum As Integer, ByVal ByteArray() As Byte, ByVal dwLen As Integer) As Integer
 
-        Dim lBuff As Integer                                                                    'いらない？いったんきになる
-        Dim idx As Integer
-        Dim ib As Byte
         Dim ret As Integer
         Dim pBuff As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
@@ -980,9 +966,6 @@ Module CspStat
     ''' </summary>
     Public Function SetColorDataWrite(ByVal lPortNum As Integer, ByVal ByteArray() As Byte, ByVal dwLen As Integer) As Integer
 
-        Dim lBuff As Integer                                                                    'いらない？いったんきになる
-        Dim idx As Integer
-        Dim ib As Byte
         Dim ret As Integer
         Dim pBuff As IntPtr
         Dim arrayObj As Runtime.InteropServices.GCHandle
