@@ -10,8 +10,6 @@
 #include <stdlib.h>
 #include <string.h>
 
-static int printer_filter;
-
 /* Reads the line of this port into model, number and firmware; 0 when there is none. */
 static int read_port(int port, int *model, int *number, char *firmware, size_t size)
 {
@@ -88,9 +86,9 @@ int GetPrinterPortNum(unsigned char *portArray, int *Size)
     return port;
 }
 
+/* The stand-in lists every attached printer; the filter setting changes nothing here. */
 int SetPrinterFilter(int lFilter)
 {
-    printer_filter = lFilter;
     return 1;
 }
 
